@@ -28,13 +28,13 @@ Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim n As Integer
+        btnOpenFile.Enabled = False
         Try
             myPort = IO.Ports.SerialPort.GetPortNames()
             For n = 0 To UBound(myPort, 1)
                 cmbPort.Items.Add(myPort(n))
             Next n
             cmbPort.Text = cmbPort.Items(0)
-            btnOpenFile.Enabled = False
         Catch Ex As Exception
             MsgBox("No ComPort available: " & vbCrLf & Ex.Message, vbCritical)
         End Try
@@ -79,9 +79,9 @@ Public Class frmMain
                         End If
 
                     Case 1 ' Daten lesen
-                        ' More than six characters between ">" and "<" drops the frame and waits
-                        ' for a new ">".
-                        If nCharCount > 5 Then
+                        ' More than six characters between ">" and "<", or "<" after fewer than
+                        ' two, drops the frame and waits for a new ">".
+                        If nCharCount > 5 Or (ch = Asc("<") And nCharCount < 2) Then
                             ' Fehler
                             nState = 0
                         ElseIf ch = Asc("<") Then
@@ -96,10 +96,9 @@ Public Class frmMain
                                 ntemp = CRC
                                 CRC = nc Xor ntemp
                             Next
-                            ' XOR of the payload chars: 30 xor 31 xor 3F = 3E hex. Format adds no
-                            ' leading zero, so only checksums 10 to FF hex can match the
-                            ' two-character field.
-                            CalcCRCString = Format(CRC, "X")
+                            ' XOR of the payload chars: 30 xor 31 xor 3F = 3E hex, as two hex
+                            ' digits like the checksum field.
+                            CalcCRCString = Format(CRC, "X2")
                             If StrComp(CalcCRCString, CRCString) = 0 Then
                                 ' CRC OK
                                 If StrComp(Mid(NutzString, 3, 1), "*") = 0 Then
