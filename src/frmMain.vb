@@ -47,7 +47,12 @@ Public Class frmMain
             SerialPort1.Parity = IO.Ports.Parity.None
             SerialPort1.StopBits = IO.Ports.StopBits.One
             SerialPort1.DataBits = 8
-            SerialPort1.Open()
+            Try
+                SerialPort1.Open()
+            Catch Ex As Exception
+                MsgBox("No ComPort available: " & vbCrLf & Ex.Message, vbCritical)
+                Exit Sub
+            End Try
             SerialPort1.ReadTimeout = 500
             btnConnect.Enabled = False
             btnOpenFile.Enabled = True

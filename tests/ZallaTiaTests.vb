@@ -106,6 +106,12 @@ Public Class FrmMainTests
         Assert.Equal({"No ComPort available !"}, Boxes)
         Assert.False(Main.SerialPort1.IsOpen)
 
+        Main.cmbPort.Text = IO.Path.Combine(Lines, "missing")
+        Answering(AddressOf Main.btnConnect.PerformClick)
+        Assert.StartsWith("No ComPort available: ", Boxes.Last())
+        Assert.False(Main.SerialPort1.IsOpen)
+        Assert.True(Main.btnConnect.Enabled)
+
         Connect("z1")
         Assert.True(Main.SerialPort1.IsOpen)
         Assert.Equal(IO.Path.Combine(Lines, "z1"), Main.SerialPort1.PortName)
