@@ -156,42 +156,50 @@ Public Class frmMain
             SendFileTextbox.Text = FileName
             SendFileTextbox.TextAlign = HorizontalAlignment.Left
 
-            Dim rdr As New IO.StreamReader(FileName)
-            ' Device answers "S" to start, "Y" for the next line, "N" to resend the line, and "E"
-            ' when done.
-            SerialPort1.Write("S")
-            Dim state = 0
-            Dim DatenLaenge = 0
-            Do While state = 0
-                If SerialPort1.BytesToRead > 0 Then
-                    ' A case matches only if exactly one character was waiting.
-                    Ok = SerialPort1.ReadExisting()
-                    Select Case Ok
-                        Case "S"
-                            CodeZeile = rdr.ReadLine & vbCr
-                            ' +1 counts the line feed dropped by ReadLine besides the added CR.
-                            DatenLaenge = Len(CodeZeile) + 1
-                            ProgressBar1.Value = 0
-                            SerialPort1.Write(CodeZeile)
-                        Case "N"
-                            SerialPort1.DiscardInBuffer()
-                            MessageBox.Show("Error!")
-                            SerialPort1.Write(CodeZeile)
-                        Case "Y"
-                            CodeZeile = rdr.ReadLine & vbCr
-                            DatenLaenge = DatenLaenge + Len(CodeZeile) + 1
-                            SerialPort1.Write(CodeZeile)
-                            ' e.g. 1234 of 5000 bytes gives 24.68, stored as 25.
-                            ProgressBar1.Value = (DatenLaenge * 100) / FileLaenge
-                            ProgressBar1.Update()
-                            ProgressBar1.Refresh()
-                        Case "E"
-                            rdr.Close()
-                            ProgressBar1.Value = 0
-                            state = 1
-                    End Select
-                End If
-            Loop
+            Using rdr As New IO.StreamReader(FileName)
+                ' Device answers "S" to start, "Y" for the next line, "N" to resend the line, and "E"
+                ' when done. A device that answers nothing for 5 s is taken as gone.
+                SerialPort1.Write("S")
+                Dim state = 0
+                Dim DatenLaenge = 0
+                Dim Antwortzeit = Date.Now.AddSeconds(5)
+                Do While state = 0
+                    If SerialPort1.BytesToRead > 0 Then
+                        ' One character at a time, so answers that arrive together are each taken.
+                        Ok = ChrW(SerialPort1.ReadChar())
+                        Select Case Ok
+                            Case "S"
+                                CodeZeile = rdr.ReadLine & vbCr
+                                ' +1 counts the line feed dropped by ReadLine besides the added CR.
+                                DatenLaenge = Len(CodeZeile) + 1
+                                ProgressBar1.Value = 0
+                                SerialPort1.Write(CodeZeile)
+                            Case "N"
+                                SerialPort1.DiscardInBuffer()
+                                MessageBox.Show("Error!")
+                                SerialPort1.Write(CodeZeile)
+                            Case "Y"
+                                CodeZeile = rdr.ReadLine & vbCr
+                                DatenLaenge = DatenLaenge + Len(CodeZeile) + 1
+                                SerialPort1.Write(CodeZeile)
+                                ' e.g. 1234 of 5000 bytes gives 24.68, stored as 25. Lines without a
+                                ' CR count one byte too many, so the value stops at 100.
+                                ProgressBar1.Value = Math.Min((DatenLaenge * 100) / FileLaenge, 100)
+                                ProgressBar1.Update()
+                                ProgressBar1.Refresh()
+                            Case "E"
+                                rdr.Close()
+                                ProgressBar1.Value = 0
+                                state = 1
+                        End Select
+                        Antwortzeit = Date.Now.AddSeconds(5)
+                    ElseIf Date.Now > Antwortzeit Then
+                        ProgressBar1.Value = 0
+                        MsgBox("Connect DEEPMAX Z1 to PC !", vbOKOnly)
+                        state = 1
+                    End If
+                Loop
+            End Using
         End If
 
         Timer1.Enabled = True

@@ -78,15 +78,20 @@ Public Class FrmMainTests
         Answering(AddressOf Main.btnConnect.PerformClick)
     End Sub
 
-    Function Flash(line As String) As String()
+    ' Flashes Records and the end-of-file record, with the given line ends, and returns what
+    ' the Z1 stand-in kept. A transfer that never ends fails when the watchdog closes the port.
+    Function Flash(line As String, Optional lineEnd As String = vbCrLf) As String()
         Dim file = IO.Path.Combine(Lines, line & "-flash.hex")
-        IO.File.WriteAllText(file, String.Join(vbCrLf, Records) & vbCrLf & ":00000001FF" & vbCrLf)
-        Connect(line)
-        Answering(AddressOf Main.btnOpenFile.PerformClick, file)
+        IO.File.WriteAllText(file, String.Join(lineEnd, Records) & lineEnd & ":00000001FF" & lineEnd)
+        If Not Main.SerialPort1.IsOpen Then Connect(line)
+        Using watchdog As New Threading.Timer(Sub(state) Main.SerialPort1.Close(), Nothing, 30000, Threading.Timeout.Infinite)
+            Answering(AddressOf Main.btnOpenFile.PerformClick, file)
+        End Using
         Assert.Equal(file, Main.SendFileTextbox.Text)
         Assert.Equal(0, Main.ProgressBar1.Value)
         Assert.True(Main.Timer1.Enabled)
-        Return IO.File.ReadAllLines(IO.Path.Combine(Lines, line & ".hex"))
+        Dim memory = IO.Path.Combine(Lines, line & ".hex")
+        Return If(IO.File.Exists(memory), IO.File.ReadAllLines(memory), {})
     End Function
 
     <Fact>
@@ -151,7 +156,23 @@ Public Class FrmMainTests
     <Fact>
     Sub FlashWritesEveryRecordToTheZ1()
         Assert.Equal(Records, Flash("z1"))
+        ' Line feeds alone: the progress count, made for CRLF, runs past the file's length.
+        Assert.Equal(Records, Flash("z1", vbLf))
         Assert.Empty(Boxes)
+    End Sub
+
+    <Fact>
+    Sub FlashEndsWhenTheZ1FallsSilent()
+        Using device As New IO.Ports.SerialPort(IO.Path.Combine(Lines, "silent.dev"), 115200)
+            device.Open()
+            Connect("silent")
+            ' Its answers S and Y arrive together, then nothing more.
+            device.Write("SY")
+            Threading.Thread.Sleep(200)
+            Assert.Empty(Flash("silent"))
+            Assert.EndsWith("S" & Records(0) & vbCr & Records(1) & vbCr, device.ReadExisting())
+            Assert.Equal({"Connect DEEPMAX Z1 to PC !"}, Boxes)
+        End Using
     End Sub
 
     <Fact>
