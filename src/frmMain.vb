@@ -23,8 +23,6 @@ Public Class frmMain
     Dim nState
     Dim nCharCount
     Dim CRC As Integer
-    Dim nc As Integer
-    Dim ntemp As Integer
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim n As Integer
@@ -97,9 +95,7 @@ Public Class frmMain
                             CRCString = Mid(RxString, nCharCount - 1, 2)
                             NutzString = Mid(RxString, 1, nCharCount - 2)
                             For Each c In NutzString.ToCharArray
-                                nc = Convert.ToInt32(c)
-                                ntemp = CRC
-                                CRC = nc Xor ntemp
+                                CRC = CRC Xor Convert.ToInt32(c)
                             Next
                             ' XOR of the payload chars: 30 xor 31 xor 3F = 3E hex, as two hex
                             ' digits like the checksum field.
