@@ -4,7 +4,7 @@ Public Class frmMain
     Dim CodeZeile As String
     Dim FileLaenge As Integer
 
-    Dim Ok As String
+    Dim Antwort As String
     Dim Command As String
     Dim ReceiveFolder As String
     Dim nZ1_Connect As Integer
@@ -162,8 +162,8 @@ Public Class frmMain
                 Do While state = 0
                     If SerialPort1.BytesToRead > 0 Then
                         ' One character at a time, so answers that arrive together are each taken.
-                        Ok = ChrW(SerialPort1.ReadChar())
-                        Select Case Ok
+                        Antwort = ChrW(SerialPort1.ReadChar())
+                        Select Case Antwort
                             Case "S"
                                 CodeZeile = rdr.ReadLine & vbCr
                                 ' +1 counts the line feed dropped by ReadLine besides the added CR.
